@@ -3,10 +3,10 @@ Imports System.Data.SqlClient
 
 Public Class Main
     ''' <summary>
-    ''' If the registry value is missing, only the appended option is left, so the first Open fails
-    ''' rather than this line.
+    ''' If the registry value is missing, the string is Nothing, so the first Open fails rather
+    ''' than this line.
     ''' </summary>
-    Dim _CADENA_CONEXION_FARMATIC As String = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\Software\Consoft\Farmatic\Settings\LastLogin\", "ConnectionStringADO", Nothing) & ";Asynchronous Processing=true"
+    Dim _CADENA_CONEXION_FARMATIC As String = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\Software\Consoft\Farmatic\Settings\LastLogin\", "ConnectionStringADO", Nothing)
     Dim datos As New Dictionary(Of String, String)           'Diccionario con los datos a sacar por el tag principal
     Dim provincias As New Dictionary(Of Integer, String)
     ''' <summary>
