@@ -99,6 +99,8 @@ Module Program
                     End Select
                 Loop
             End Using
+        Catch ex As IOException
+            ' the client went away
         Catch ex As Exception
             Console.Error.WriteLine(ex.Message)
         Finally
