@@ -10,15 +10,23 @@ Public Class SolicitarTests
         form.Close()
     End Sub
 
-    <Fact>
-    Sub RequestIsMailedFromTheSerialsAccount()
+    ' Asks for the sign-up with a good e-mail and mobile; checks that the test message and then the
+    ' request went out from the account given, and returns both.
+    Function MailedFrom(account As String) As String()
         Dim form = Opened()
         Dim mail As String() = Nothing
         Assert.Equal({"Solicitud realizada"}, Solicitar(form, "farmacia@ejemplo.example", "612345678", mail))
         Assert.Equal(2, mail.Length)
-        Assert.Contains("From: TEST <envio8@empresa-ejemplo.example>", mail(0))
+        Assert.Contains("From: TEST <" & account & ">", mail(0))
+        Assert.Contains("From: Solicitud Alta WEB <" & account & ">", mail(1))
+        form.Close()
+        Return mail
+    End Function
+
+    <Fact>
+    Sub RequestIsMailedFromTheSerialsAccount()
+        Dim mail = MailedFrom("envio8@empresa-ejemplo.example")
         Assert.Contains("To: testSmtp@empresa-ejemplo.example", mail(0))
-        Assert.Contains("From: Solicitud Alta WEB <envio8@empresa-ejemplo.example>", mail(1))
         Assert.Contains("To: altasweb@empresa-ejemplo.example", mail(1))
         Assert.Contains("Subject: Solicitud de Alta en la WEB", mail(1))
         For Each line In {"FARMACIANOMBRE;FARMACIA EJEMPLO PEREZ", "FARMACIANIF;B12345678", "FARMACIAPOBLACION;SABADELL",
@@ -26,20 +34,11 @@ Public Class SolicitarTests
             Assert.Contains(vbCrLf & line & vbCrLf, mail(1))
         Next
         Assert.Matches("\r\nPUERTA;\d+\.\d+\.\d+\.\d+\r\n", mail(1))
-        form.Close()
     End Sub
 
     <Fact>
     Sub RefusedAccountFallsBackToEnvio99()
-        WithSerial("12345677", Sub()
-                                   Dim form = Opened()
-                                   Dim mail As String() = Nothing
-                                   Assert.Equal({"Solicitud realizada"}, Solicitar(form, "farmacia@ejemplo.example", "612345678", mail))
-                                   Assert.Equal(2, mail.Length)
-                                   Assert.Contains("From: TEST <envio99@empresa-ejemplo.example>", mail(0))
-                                   Assert.Contains("From: Solicitud Alta WEB <envio99@empresa-ejemplo.example>", mail(1))
-                                   form.Close()
-                               End Sub)
+        WithSerial("12345677", Sub() MailedFrom("envio99@empresa-ejemplo.example"))
     End Sub
 
     <Fact>
