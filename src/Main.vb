@@ -166,16 +166,17 @@ Public Class Main
         ' later reads NSERIE from Serie.
         Call Serie()
         Call PuertaEnlace()
-        ' Each lookup throws KeyNotFoundException if its parameter row was missing from the query.
-        ' That happens before the blank checks below.
+        ' Each lookup but PROVINCIA's throws KeyNotFoundException if its parameter row was missing
+        ' from the query. That happens before the blank checks below.
         Label6.Text = datos("FARMACIANOMBRE")
         Label7.Text = datos("FARMACIAPOBLACION")
         Label8.Text = datos("NSERIE")
         Label9.Text = datos("FARMACIANIF")
-        ' Provinces are keyed by Integer but PROVINCIA is text, so it is converted implicitly: "8"
-        ' or "08" gives 8 and then "BARCELONA". Text that is not numeric, or a number outside
-        ' 1–52, throws here.
-        Label10.Text = provincias(datos("PROVINCIA"))
+        ' Provinces are keyed by Integer but PROVINCIA is text, so it goes through Val: "8" or "08"
+        ' gives 8 and then "BARCELONA". A PROVINCIA that is missing, blank, not numeric or outside
+        ' 1–52 leaves the province blank, and the checks below report it.
+        Dim provincia As String = ""
+        Label10.Text = If(datos.TryGetValue("PROVINCIA", provincia) AndAlso provincias.ContainsKey(Val(provincia)), provincias(Val(provincia)), "")
         'Comprobar si algun dato importante está en blanco:
         Dim mensaje As String = ""
         If datos("FARMACIANOMBRE").Trim() = "" Then
@@ -183,6 +184,9 @@ Public Class Main
         End If
         If datos("FARMACIAPOBLACION").Trim() = "" Then
             mensaje = mensaje & "La población no está indicada, configúrela en Parámetros -> datos Farmacia" & vbNewLine
+        End If
+        If Label10.Text = "" Then
+            mensaje = mensaje & "La provincia no está indicada, configúrela en Parámetros -> Bot Plus" & vbNewLine
         End If
         ' A serial equal to this fixed value is reported as incorrect and blocks the request.
         If datos("NSERIE").Trim() = "80806352" Then
@@ -263,7 +267,7 @@ Public Class Main
     Private Sub PuertaEnlace()
         'sacamos datos por prioridad del adaptador de red
         Dim ConjuntoUdp As New ArrayList
-        Dim gatewayMasRapido As String
+        Dim gatewayMasRapido As String = ""
         Dim nics As System.Net.NetworkInformation.NetworkInterface() = System.Net.NetworkInformation.NetworkInterface.GetAllNetworkInterfaces()
         For Each nic As System.Net.NetworkInformation.NetworkInterface In nics
             Dim ips = nic.GetIPProperties()
@@ -281,12 +285,12 @@ Public Class Main
             Next
         Next
         'buscaral que más coincida    
-        gatewayMasRapido = ConjuntoUdp(0)
+        If ConjuntoUdp.Count > 0 Then gatewayMasRapido = ConjuntoUdp(0)
         For Each gw In ConjuntoUdp
             ' Only provinces 15, 27, 32 and 36 (CORUÑA (A), LUGO, OURENSE, PONTEVEDRA in the table
             ' above) prefer a gateway starting with "10". The comparison is on text, so "015"
             ' would not match.
-            Select Case datos("PROVINCIA")
+            Select Case If(datos.ContainsKey("PROVINCIA"), datos("PROVINCIA"), "")
                 'si es coruña, lugo, pontevedra u ourense buscamos la red 10
                 Case "15", "27", "32", "36"
                     If Mid(gw, 1, 2) = "10" Then
@@ -360,22 +364,22 @@ Public Class Main
                         smtp.SetAuthData(login, pass)
                         smtp.Send(builder)
                     End Using
+                    MsgBox("Solicitud realizada")
                 Catch ex As Exception
-
+                    MsgBox(ex.Message)
                 End Try
             End Using
         Catch exa As Exception
             MsgBox(exa.Message)
         End Try
-        MsgBox("Solicitud realizada")
     End Sub
     'ESPERA POR CUENTA CORRECTA
     Private Sub esperarSmtpOk()
         Dim cuentas As Integer = 0
         cuentaMailEnvio = cuentaParaEnviar()
-        ' This retries every 10 seconds on the UI thread. It does not return while both the
-        ' serial's account and the fallback account fail their test send.
-        While cuentaMailEnvio = ""
+        ' This retries every 10 seconds on the UI thread, at most 3 times, while both the serial's
+        ' account and the fallback account fail their test send; then the account stays "".
+        While cuentaMailEnvio = "" And cuentas < 3
             cuentas += 1
             Threading.Thread.Sleep(10000)
             cuentaMailEnvio = cuentaParaEnviar()
@@ -461,13 +465,14 @@ Public Class Main
         Application.DoEvents()
         Dim registros As Integer = 0
         Try
-            Dim conector As New SqlConnection
-            Dim command As New SqlCommand(query, conector)
-            command.CommandTimeout = 3600
-            conector.ConnectionString = _CADENA_CONEXION_FARMATIC
-            conector.Open()
-            registros = command.ExecuteScalar
-            conector.Close()
+            Using conector As New SqlConnection
+                Dim command As New SqlCommand(query, conector)
+                command.CommandTimeout = 3600
+                conector.ConnectionString = _CADENA_CONEXION_FARMATIC
+                conector.Open()
+                registros = command.ExecuteScalar
+                conector.Close()
+            End Using
         Catch ex As Exception
             MessageBox.Show("error ejecutando Scalar")
         End Try

@@ -31,18 +31,21 @@ Public Class MainTests
     End Sub
 
     <Fact>
-    Sub BlankNifBlocksTheRequest()
+    Sub BlankNifAndMissingProvinceBlockTheRequest()
         Dim form As New AltaWeb.Main()
         Dim solicitar = Find(form, "Button1")
         form.ejecutarComand("UPDATE Parametro SET Valor = '' WHERE IdParametro = 'FarmaciaNif'")
+        form.ejecutarComand("DELETE FROM Parametro WHERE IdParametro = 'Provincia'")
         Try
             Dim shown = Messages(AddressOf form.Show)
             Assert.Single(shown)
-            Assert.StartsWith("El NIF no está indicado", shown(0))
+            Assert.StartsWith("La provincia no está indicada", shown(0))
+            Assert.Contains(vbNewLine & "El NIF no está indicado", shown(0))
             Assert.False(solicitar.Enabled)
             Assert.True(form.IsDisposed)
         Finally
             form.ejecutarComand("UPDATE Parametro SET Valor = 'B12345678' WHERE IdParametro = 'FarmaciaNif'")
+            form.ejecutarComand("INSERT INTO Parametro VALUES ('Bot Plus', 'Provincia', '8')")
         End Try
     End Sub
 

@@ -41,6 +41,25 @@ Public Class SolicitarTests
         WithSerial("12345677", Sub() MailedFrom("envio99@empresa-ejemplo.example"))
     End Sub
 
+    ' Both accounts refused: after the retries (30 s) the error is shown, not success.
+    <Fact>
+    Sub RefusedAccountsShowTheError()
+        Dim accounts = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../stubs/smtp-accounts.txt")
+        Dim kept = File.ReadAllText(accounts)
+        File.WriteAllText(accounts, "")
+        Try
+            Dim form = Opened()
+            Dim mail As String() = Nothing
+            Dim shown = Solicitar(form, "farmacia@ejemplo.example", "612345678", mail)
+            Assert.Single(shown)
+            Assert.NotEqual("Solicitud realizada", shown(0))
+            Assert.Empty(mail)
+            form.Close()
+        Finally
+            File.WriteAllText(accounts, kept)
+        End Try
+    End Sub
+
     <Fact>
     Sub CerrarClosesTheWindow()
         Dim form = Opened()

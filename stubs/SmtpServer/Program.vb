@@ -1,16 +1,16 @@
 ' Stand-in for the SMTP server smtp.1and1.es:465 that AltaWeb mails through, so that it runs here.
 ' It listens on 127.0.0.1 with TLS from the connect, takes AUTH PLAIN and AUTH LOGIN against the
-' accounts file (a "login;password" line each), and writes each message it accepts as one .eml
-' file into the folder it is given.
+' accounts file (a "login;password" line each, read at each AUTH), and writes each message it
+' accepts as one .eml file into the folder it is given.
 ' Usage: mono SmtpServer.exe certificate.pfx accounts.txt mailfolder [port]
 Module Program
     Dim certificate As X509Certificate2
-    Dim accounts As String()
+    Dim accounts As String
     Dim folder As String
 
     Sub Main(args As String())
         certificate = New X509Certificate2(args(0), "")
-        accounts = File.ReadAllLines(args(1))
+        accounts = args(1)
         folder = args(2)
         Directory.CreateDirectory(folder)
         Dim listener As New TcpListener(IPAddress.Loopback, If(args.Length > 3, CInt(args(3)), 465))
@@ -48,7 +48,7 @@ Module Program
                                 login = Decode(If(words.Length > 2, words(2), Ask(reader, writer, "334 VXNlcm5hbWU6")))
                                 password = Decode(Ask(reader, writer, "334 UGFzc3dvcmQ6"))
                             End If
-                            If accounts.Contains(login & ";" & password) Then
+                            If File.ReadAllLines(accounts).Contains(login & ";" & password) Then
                                 user = login
                                 writer.WriteLine("235 2.7.0 Authentication successful")
                             Else
