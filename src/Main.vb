@@ -250,14 +250,14 @@ Public Class Main
         nserieReg = ejecutarScalar(queryString)
         ' The 32-bit registry path is tried first, then the Wow6432Node path. ISNULL turns a
         ' missing value into 0, and a failed query also returns 0.
-        If Trim(nserieReg = 0) Then
+        If nserieReg = 0 Then
             queryString = "DECLARE @Valor char(255)
                  EXECUTE master.dbo.xp_regread 'HKEY_LOCAL_MACHINE','Software\Wow6432Node\Consoft\FARMATIC\1.0\','Serial',@Valor OUTPUT
                  SELECT ISNULL(@Valor,0)"
             nserieReg = ejecutarScalar(queryString)
         End If
-        If Trim(nserieReg = 0) Then
-            nserieReg = "99999999"
+        If nserieReg = 0 Then
+            nserieReg = 99999999
         End If
         ' The serial is stored as an Integer, so leading zeros are lost: "00123456" is sent as
         ' "123456".
