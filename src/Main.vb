@@ -413,7 +413,7 @@ Public Class Main
         Dim sslType As vmimeNET.Smtp.eSecurity = vmimeNET.Smtp.eSecurity.SSL
         Dim EmailTo = "testSmtp@empresa-ejemplo.example"
         Dim Fantasia = "TEST"
-        Dim EmailFrom As String = "TEST" & "<" & login & ">"
+        Dim EmailFrom As String = Fantasia & "<" & login & ">"
         Dim resultado As Boolean = False
         Try
             Using builder = New vmimeNET.EmailBuilder(EmailFrom, "Prueba")
