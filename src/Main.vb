@@ -266,7 +266,7 @@ Public Class Main
     End Sub
     Private Sub PuertaEnlace()
         'sacamos datos por prioridad del adaptador de red
-        Dim ConjuntoUdp As New ArrayList
+        Dim ConjuntoGateways As New ArrayList
         Dim gatewayMasRapido As String = ""
         Dim nics As System.Net.NetworkInformation.NetworkInterface() = System.Net.NetworkInformation.NetworkInterface.GetAllNetworkInterfaces()
         For Each nic As System.Net.NetworkInformation.NetworkInterface In nics
@@ -277,7 +277,7 @@ Public Class Main
                 'Nos quitamos las IPV6
                 If Not dato.Contains(":") Then
                     'anyadimos la primera ipv4 de cada adaptador
-                    ConjuntoUdp.Add(dato)
+                    ConjuntoGateways.Add(dato)
                     ' This leaves only the inner loop, so each adapter adds at most one IPv4
                     ' gateway.
                     Exit For
@@ -285,8 +285,8 @@ Public Class Main
             Next
         Next
         'buscaral que más coincida    
-        If ConjuntoUdp.Count > 0 Then gatewayMasRapido = ConjuntoUdp(0)
-        For Each gw In ConjuntoUdp
+        If ConjuntoGateways.Count > 0 Then gatewayMasRapido = ConjuntoGateways(0)
+        For Each gw In ConjuntoGateways
             ' Only provinces 15, 27, 32 and 36 (CORUÑA (A), LUGO, OURENSE, PONTEVEDRA in the table
             ' above) prefer a gateway starting with "10". The comparison is on text, so "015"
             ' would not match.
