@@ -444,7 +444,7 @@ Public Class Main
         ' Queries run on the UI thread, and DoEvents lets pending window messages run before each
         ' one.
         Application.DoEvents()
-        Dim dataI As New DataTable
+        Dim tabla As New DataTable
         Dim conector As New SqlConnection(_CADENA_CONEXION_FARMATIC)
         Using conector
             Dim command As New SqlCommand(query, conector)
@@ -452,11 +452,11 @@ Public Class Main
             command.CommandTimeout = 3600
             conector.Open()
             Using dreader As SqlDataReader = command.ExecuteReader
-                dataI.Load(dreader)
+                tabla.Load(dreader)
             End Using
             conector.Close()
         End Using
-        ejecutarComand = dataI
+        ejecutarComand = tabla
     End Function
     'EJECUTAR SCALARY DEVOLVER
     Public Function ejecutarScalar(query As String)
